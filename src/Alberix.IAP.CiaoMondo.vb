@@ -18,7 +18,7 @@ Public Class IAPManager
         End SyncLock
     End Sub
 
-    Public Shared Function Start(ByRef lm As ILicenseManager) As Alberix.IAP.LicensingObjects.LicenseStatus
+    Public Shared Function Start(ByRef lm As ILicenseManager) As Global.Alberix.IAP.LicensingObjects.LicenseStatus
         Dim f As New frmMain()
         f.lm = lm
         ' Show returns at once, so LicStatus is read before the user acts.

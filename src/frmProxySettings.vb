@@ -1,12 +1,12 @@
 Friend Class frmProxySettings
 
-    Public ReadOnly Property ProxySettings As Alberix.IAP.Utils.ProxyProvider
+    Public ReadOnly Property ProxySettings As Global.Alberix.IAP.Utils.ProxyProvider
         Get
 
             Dim porta As Integer
             ' Empty or non-numeric port text leaves porta at 0 without raising an error.
             Integer.TryParse(txtPort.Text, porta)
-            Return New Alberix.IAP.Utils.ProxyProvider(txtServer.Text, porta, txtUser.Text, txtPassword.Text)
+            Return New Global.Alberix.IAP.Utils.ProxyProvider(txtServer.Text, porta, txtUser.Text, txtPassword.Text)
         End Get
     End Property
 

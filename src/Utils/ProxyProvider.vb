@@ -33,7 +33,7 @@ Friend Class ProxyProvider
 		End Get
 	End Property
 
-    Public Shared Function NeedProxy(ByRef ws As IAPService) As Boolean
+    Public Shared Function NeedProxy(ByRef ws As Global.Alberix.IAP.Alberix.IAP.IAPService) As Boolean
         Dim settings = WebRequest.DefaultWebProxy
         Dim isAdmin = settings.IsBypassed(New Uri(ws.Url))
         Return Not isAdmin
