@@ -96,7 +96,9 @@ Friend Class frmMain
     End Sub
     Private Sub PictureVisible(ByRef sender As PictureBox, ByVal val As Boolean)
         Try
-            If sender.InvokeRequired Then
+            ' Asks the form, not the picture: a picture that was never shown has no handle yet, so
+            ' it would not ask for Invoke and its window would be made on the worker thread.
+            If InvokeRequired Then
                 Dim d As New SetBoolean(AddressOf PictureVisible)
                 Invoke(d, New Object() {sender, val})
             Else
