@@ -19,8 +19,8 @@ Public Class IAPService
     ''' </summary>
     Private Shared _url As String = ""
     ''' <summary>
-    ''' Nothing means the client is left with its default proxy. This is set only after a
-    ''' user-entered proxy reached the service and its settings file was saved.
+    ''' Nothing means the client is left with its default proxy. This is set only after the
+    ''' stored proxy, or a user-entered one whose settings file was saved, reached the service.
     ''' </summary>
     Private Shared _proxy As IWebProxy = Nothing
 
@@ -176,6 +176,11 @@ Public Class IAPService
 
                         End If
 
+
+                    Else
+
+                        'the stored proxy reaches the service: use it for every call
+                        _proxy = proxy
 
                     End If
 
