@@ -12,12 +12,17 @@ Friend Module Programs
         Return dir
     End Function
 
-    ''' <summary>Copies the program and the libraries beside the test assembly into dir.</summary>
+    ''' <summary>
+    ''' Copies the programs and the libraries beside the test assembly into dir, with the example
+    ''' host's settings pointed at the service stand-in of the tests.
+    ''' </summary>
     Friend Sub CopyProgram(dir As String)
         Dim here As String = AppDomain.CurrentDomain.BaseDirectory
         For Each f As String In Directory.GetFiles(here, "*.exe").Concat(Directory.GetFiles(here, "System.*.dll"))
             File.Copy(f, Path.Combine(dir, Path.GetFileName(f)), True)
         Next
+        Dim config As String = File.ReadAllText(Path.Combine(here, "ExampleHost.exe.config"))
+        File.WriteAllText(Path.Combine(dir, "ExampleHost.exe.config"), config.Replace("localhost:58083", "localhost:" & ServiceFixture.Port))
     End Sub
 
     ''' <summary>
