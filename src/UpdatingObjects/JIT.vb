@@ -302,8 +302,10 @@ Namespace UpdatingObjects
 
         Friend Sub LaunchInstaller()
             Dim ProgramFileName As String = updateFolder & Me.IAPUpdater
-            Dim Args As String = """" & System.Diagnostics.Process.GetCurrentProcess.MainModule.FileName & """ """ & System.Diagnostics.Process.GetCurrentProcess.ProcessName & """"
-            Utils.Processes.StartProcessWithPrivileges(ProgramFileName, Args, updateFolder)
+            ' The entry assembly is the host's exe; under Mono the main module is the runtime itself.
+            Dim Args As String = """" & System.Reflection.Assembly.GetEntryAssembly().Location & """ """ & System.Diagnostics.Process.GetCurrentProcess.ProcessName & """"
+            ' A full path: under Mono the new process changes to this folder without mapping "\".
+            Utils.Processes.StartProcessWithPrivileges(ProgramFileName, Args, IO.Path.GetFullPath(updateFolder))
         End Sub
 
         Public Sub DoUpdate(ByRef lm As [Interface].ILicenseManager)
@@ -592,7 +594,7 @@ Namespace UpdatingObjects
         Private Function IsInsideApplicationFolder(path As String) As Boolean
             Try
                 Dim baseFull As String = IO.Path.GetFullPath(applicationFolder)
-                If Not baseFull.EndsWith("\") Then baseFull &= "\"
+                If Not baseFull.EndsWith(IO.Path.DirectorySeparatorChar) Then baseFull &= IO.Path.DirectorySeparatorChar
                 Dim full As String = IO.Path.GetFullPath(path)
                 Return full.StartsWith(baseFull, StringComparison.OrdinalIgnoreCase)
             Catch ex As Exception
