@@ -5,7 +5,7 @@ Namespace UpdatingObjects
         Private TempFileName As String = ""
 
         Public Sub New(originalFileName As String, tempRepository As String)
-            OriginalFilename = originalFileName
+            Me.OriginalFilename = originalFileName
             If tempRepository.EndsWith("\") Then
                 TempFileName = tempRepository & Now.Ticks.ToString("X") & ".iap"
             Else
