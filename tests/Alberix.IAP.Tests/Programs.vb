@@ -5,6 +5,9 @@ Imports System.IO
 ''' </summary>
 Friend Module Programs
 
+    ''' <summary>The port of the service that the licence tests share.</summary>
+    Friend Const ServicePort As Integer = 58084
+
     ''' <summary>A new empty folder under the system temp folder.</summary>
     Friend Function NewFolder(name As String) As String
         Dim dir As String = Path.Combine(Path.GetTempPath(), "iaptests", name & "-" & Guid.NewGuid().ToString("N"))
@@ -13,16 +16,18 @@ Friend Module Programs
     End Function
 
     ''' <summary>
-    ''' Copies the programs and the libraries beside the test assembly into dir, with the example
-    ''' host's settings pointed at the service stand-in of the tests.
+    ''' Copies the programs and the libraries beside the test assembly into dir, with the hosts'
+    ''' settings pointed at the service stand-in on the given port.
     ''' </summary>
-    Friend Sub CopyProgram(dir As String)
+    Friend Sub CopyProgram(dir As String, Optional port As Integer = ServicePort)
         Dim here As String = AppDomain.CurrentDomain.BaseDirectory
         For Each f As String In Directory.GetFiles(here, "*.exe").Concat(Directory.GetFiles(here, "System.*.dll"))
             File.Copy(f, Path.Combine(dir, Path.GetFileName(f)), True)
         Next
-        Dim config As String = File.ReadAllText(Path.Combine(here, "ExampleHost.exe.config"))
-        File.WriteAllText(Path.Combine(dir, "ExampleHost.exe.config"), config.Replace("localhost:58083", "localhost:" & ServiceFixture.Port))
+        Dim config As String = File.ReadAllText(Path.Combine(here, "ExampleHost.exe.config")).Replace("localhost:58083", "localhost:" & port)
+        For Each host As String In {"ExampleHost", "UpdateCheckHost"}
+            File.WriteAllText(Path.Combine(dir, host & ".exe.config"), config)
+        Next
     End Sub
 
     ''' <summary>
@@ -44,9 +49,10 @@ Friend Module Programs
             Dim out = p.StandardOutput.ReadToEndAsync()
             p.StandardInput.Write(input)
             p.StandardInput.Close()
-            If Not p.WaitForExit(seconds * 1000) Then
-                p.Kill()
-                Throw New TimeoutException(exe & " did not end: " & out.Result & err.Result)
+            ' The output ends when every process that inherited it has ended too.
+            If Not p.WaitForExit(seconds * 1000) OrElse Not Threading.Tasks.Task.WaitAll({out, err}, seconds * 1000) Then
+                If Not p.HasExited Then p.Kill()
+                Throw New TimeoutException(exe & " did not end")
             End If
             Return out.Result & err.Result
         End Using

@@ -1,28 +1,29 @@
-Imports System.IO
 Imports System.Net
 Imports Xunit
 
-''' <summary>
-''' Runs the service stand-in of stubs/ on the port that the test assembly's config names, with an
-''' updates folder of its own, and points this process's service address at it while it is up
-''' (the test host does not read the test assembly's settings file under Mono).
-''' </summary>
-Public Class ServiceFixture
+''' <summary>The service stand-in of stubs/, run on a port of the tests with an updates folder of its own.</summary>
+Public Class ServiceStandIn
     Implements IDisposable
 
-    Public Const Port As Integer = 58084
+    Public ReadOnly Port As Integer
     Public ReadOnly Updates As String = NewFolder("updates")
-    Public Shared ReadOnly ServiceUrl As String = String.Format("http://localhost:{0}/Alberix.IAPService/IAPService.asmx", Port)
+    Private ReadOnly mandatory As Boolean
     Private stub As Process
 
-    Public Sub New()
+    Public Sub New(port As Integer, Optional mandatory As Boolean = False)
+        Me.Port = port
+        Me.mandatory = mandatory
         StartService()
-        Global.Alberix.IAP.My.MySettings.Default("IAP_REPOSITORY") = ServiceUrl
-        Assert.True(Global.Alberix.IAP.IAPService.IsOnline())
     End Sub
 
-    Public Sub StartService(Optional mandatory As Boolean = False)
-        Dim exe As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "IAPServiceStub.exe")
+    Public ReadOnly Property Url(Optional path As String = "IAPService.asmx") As String
+        Get
+            Return String.Format("http://localhost:{0}/Alberix.IAPService/{1}", Port, path)
+        End Get
+    End Property
+
+    Public Sub StartService()
+        Dim exe As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "IAPServiceStub.exe")
         Dim psi As New ProcessStartInfo("mono", String.Format("""{0}"" {1} ""{2}"" {3}", exe, Port, Updates, If(mandatory, "mandatory", "")))
         psi.UseShellExecute = False
         psi.RedirectStandardOutput = True
@@ -32,7 +33,7 @@ Public Class ServiceFixture
         stub.BeginErrorReadLine()
         For i As Integer = 1 To 100
             Try
-                Using r As WebResponse = WebRequest.Create(ServiceUrl).GetResponse()
+                Using r As WebResponse = WebRequest.Create(Url).GetResponse()
                     Return
                 End Using
             Catch ex As WebException
@@ -44,7 +45,7 @@ Public Class ServiceFixture
     End Sub
 
     Public Sub StopService()
-        If stub IsNot Nothing AndAlso Not stub.HasExited Then
+        If Not stub.HasExited Then
             stub.Kill()
             stub.WaitForExit()
         End If
@@ -52,6 +53,21 @@ Public Class ServiceFixture
 
     Public Sub Dispose() Implements IDisposable.Dispose
         StopService()
+    End Sub
+
+End Class
+
+''' <summary>
+''' The service of the tests that run in this process: the setting that points the client at it is
+''' set here, since the test host does not read the test assembly's settings file under Mono.
+''' </summary>
+Public Class ServiceFixture
+    Inherits ServiceStandIn
+
+    Public Sub New()
+        MyBase.New(ServicePort)
+        Global.Alberix.IAP.My.MySettings.Default("IAP_REPOSITORY") = Url
+        Assert.True(Global.Alberix.IAP.IAPService.IsOnline())
     End Sub
 
 End Class
