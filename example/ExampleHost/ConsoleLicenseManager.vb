@@ -11,7 +11,7 @@ Imports Alberix.IAP.UpdatingObjects
 Public Class ConsoleLicenseManager
     Implements ILicenseManager
 
-    Public Shared DataFile As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "license.dat")
+    Private Shared ReadOnly DataFile As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "license.dat")
 
     Public Function LoadLocalLicenseData() As LicenseInfo Implements ILicenseManager.LoadLocalLicenseData
         Try
