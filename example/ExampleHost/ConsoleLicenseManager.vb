@@ -36,7 +36,7 @@ Public Class ConsoleLicenseManager
     End Function
 
     Public Function DesireRegistration() As Boolean Implements ILicenseManager.DesireRegistration
-        Return Ask("Register this installation now? (y/n)").ToLower() = "y"
+        Return Confirm("Register this installation now?")
     End Function
 
     Public Function RequestOnlineRegistrationData() As LicenseInfo Implements ILicenseManager.RequestOnlineRegistrationData
@@ -48,11 +48,11 @@ Public Class ConsoleLicenseManager
     End Function
 
     Public Function DesireMandatoryUpdates() As Boolean Implements ILicenseManager.DesireMandatoryUpdates
-        Return Ask("A mandatory update is available. Update now? (y/n)").ToLower() = "y"
+        Return Confirm("A mandatory update is available. Update now?")
     End Function
 
     Public Sub HasUpdates(ByRef updFunc As UpdateProcedure) Implements ILicenseManager.HasUpdates
-        If Ask("An update is available. Update now? (y/n)").ToLower() = "y" Then updFunc(Me)
+        If Confirm("An update is available. Update now?") Then updFunc(Me)
     End Sub
 
     Public Sub LicenseNotify(ByRef args As LicenseNotifyArgs) Implements ILicenseManager.LicenseNotify
@@ -77,6 +77,10 @@ Public Class ConsoleLicenseManager
         Dim contributor As Integer
         Integer.TryParse(Ask("Contributor number:"), contributor)
         Return New LicenseInfo With {.LicenseKey = key, .Company = company, .ContributorID = contributor}
+    End Function
+
+    Private Function Confirm(question As String) As Boolean
+        Return Ask(question & " (y/n)").ToLower() = "y"
     End Function
 
     Private Function Ask(question As String) As String

@@ -24,11 +24,11 @@ Public Class LicenseRulesTests
     Private Shared Function Verify(license As DataTable, Optional licenseMachine As DataTable = Nothing,
                                    Optional machine As DataTable = Nothing) As LicenseStatus
         Dim s As New LicenseStatus
-        Dim rules As New Dictionary(Of String, DataTable) From {
-            {"vConfigurations", Row("SERVICEDATE", ServiceDate.ToString("s"), "MACHINECOUNT", "1", "MAXMACHINES", "2")},
-            {"vLicense", license}, {"vLicenseMachine", If(licenseMachine, ActiveMachine)}, {"vMachine", If(machine, ActiveMachine)}}
-        For Each rule In rules
-            GetType(Global.Alberix.IAP.IAPService).GetMethod(rule.Key, BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, {s, rule.Value})
+        Dim rules() As String = {"vConfigurations", "vLicense", "vLicenseMachine", "vMachine"}
+        Dim tables() As DataTable = {Row("SERVICEDATE", ServiceDate.ToString("s"), "MACHINECOUNT", "1", "MAXMACHINES", "2"),
+                                     license, If(licenseMachine, ActiveMachine), If(machine, ActiveMachine)}
+        For i As Integer = 0 To rules.Length - 1
+            GetType(Global.Alberix.IAP.IAPService).GetMethod(rules(i), BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, {s, tables(i)})
         Next
         Return s
     End Function

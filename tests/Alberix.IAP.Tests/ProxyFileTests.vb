@@ -6,29 +6,30 @@ Imports Xunit
 <Collection("service")>
 Public Class ProxyFileTests
 
-    ''' <summary>Saves settings to the proxy file in dir, as the proxy dialog's settings are saved.</summary>
-    Private Shared Function SaveIn(dir As String, settings As ProxyProvider) As String
+    ''' <summary>Runs work with the proxy file at file, as the proxy dialog's settings are kept.</summary>
+    Private Shared Function WithProxyFile(Of T)(file As String, work As Func(Of T)) As T
         Dim before As String = ProxyProvider.filename
-        ProxyProvider.filename = Path.Combine(dir, "proxydefs.xml")
+        ProxyProvider.filename = file
         Try
-            Assert.True(settings.SaveConfigs())
-            Return ProxyProvider.filename
+            Return work()
         Finally
             ProxyProvider.filename = before
         End Try
     End Function
 
+    Private Shared Sub SaveIn(file As String, settings As ProxyProvider)
+        Assert.True(WithProxyFile(file, AddressOf settings.SaveConfigs))
+    End Sub
+
     <Fact>
     Public Sub TheSavedProxyIsEncryptedAndLoadsBack()
-        Dim file As String = SaveIn(NewFolder("proxy"), New ProxyProvider("http://proxy.example", 3128, "ana", "segredo"))
+        Dim file As String = Path.Combine(NewFolder("proxy"), "proxydefs.xml")
+        SaveIn(file, New ProxyProvider("http://proxy.example", 3128, "ana", "segredo"))
         Dim text As String = IO.File.ReadAllText(file)
         Assert.DoesNotContain("proxy.example", text)
         Assert.DoesNotContain("segredo", text)
 
-        Dim before As String = ProxyProvider.filename
-        ProxyProvider.filename = file
-        Dim loaded As ProxyProvider = ProxyProvider.LoadConfigs()
-        ProxyProvider.filename = before
+        Dim loaded As ProxyProvider = WithProxyFile(file, AddressOf ProxyProvider.LoadConfigs)
 
         Assert.Equal({"http://proxy.example", "3128", "ana", "segredo"}, {loaded.Address, loaded.Port.ToString(), loaded.User, loaded.Pass})
         Dim proxy As WebProxy = CType(loaded.Proxy, WebProxy)
@@ -43,7 +44,7 @@ Public Class ProxyFileTests
         Dim config As String = Path.Combine(dir, "ExampleHost.exe.config")
         IO.File.WriteAllText(config, IO.File.ReadAllText(config).Replace("localhost:", "iap.invalid:"))
         IO.File.WriteAllLines(Path.Combine(dir, "license.dat"), {"KEY-1", "ACME", "7"})
-        SaveIn(dir, New ProxyProvider("http://localhost", ServicePort, "", ""))
+        SaveIn(Path.Combine(dir, "proxydefs.xml"), New ProxyProvider("http://localhost", ServicePort, "", ""))
 
         Dim output As String = Run(Path.Combine(dir, "ExampleHost.exe"), "", NewFolder("tmp"))
 
