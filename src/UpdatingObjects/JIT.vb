@@ -475,7 +475,11 @@ Namespace UpdatingObjects
                 If IO.Directory.Exists(IAPRollbackFolder) Then
 
                     For Each rd As RollbackFileInfo In RollbackList.Values
-                        rd.Rollback()
+                        Try
+                            rd.Rollback()
+                        Catch ex As Exception
+                            success = False
+                        End Try
                     Next
 
                 End If
@@ -557,6 +561,9 @@ Namespace UpdatingObjects
                     Dim fi As New IO.FileInfo(tempFileName)
                     If Not fi.Directory.Exists Then fi.Directory.Create()
                     wc.DownloadFile(f.REPOSITORY, tempFileName)
+                    If Not Utils.Files.GenerateCRC(tempFileName).Equals(f.CHECKSUM) Then
+                        Throw New Exception("IAP Update, checksum mismatch")
+                    End If
                     fi.CreationTime = f.FILEDATE
                     fi.LastWriteTime = f.FILEDATE
                     fi = Nothing

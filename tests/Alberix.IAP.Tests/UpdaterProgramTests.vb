@@ -1,5 +1,7 @@
 Imports System.IO
+Imports System.Reflection
 Imports Alberix.IAP.UpdatingObjects
+Imports Alberix.IAP.Utils
 Imports Xunit
 
 ''' <summary>
@@ -21,14 +23,14 @@ Public Class UpdaterProgramTests
         File.WriteAllText(Path.Combine(host, "a.txt"), "old")
     End Sub
 
-    ''' <summary>Writes the pack: one file row for each local path and download address.</summary>
+    ''' <summary>Writes the pack: one file row for each local path, download address and checksum.</summary>
     Private Sub WritePack(files(,) As String)
         Dim ds As New DataSet
         ds.Tables.Add("PACKAGE").Columns.AddRange({New DataColumn("PACKAGEID"), New DataColumn("MANDATORY")})
         ds.Tables(0).Rows.Add("1", "true")
-        ds.Tables.Add("FILES").Columns.AddRange({New DataColumn("LOCALPATH"), New DataColumn("REPOSITORY"), New DataColumn("FILEDATE")})
+        ds.Tables.Add("FILES").Columns.AddRange({New DataColumn("LOCALPATH"), New DataColumn("REPOSITORY"), New DataColumn("FILEDATE"), New DataColumn("CHECKSUM")})
         For i As Integer = 0 To files.GetLength(0) - 1
-            ds.Tables(1).Rows.Add(files(i, 0), files(i, 1), "2026-01-02T03:04:05")
+            ds.Tables(1).Rows.Add(files(i, 0), files(i, 1), "2026-01-02T03:04:05", files(i, 2))
         Next
         Dim pack As New UpdatePackage
         Assert.True(pack.LoadPackage(ds))
@@ -53,7 +55,8 @@ Public Class UpdaterProgramTests
         File.WriteAllText(Path.Combine(host, "gone.txt"), "kept")
         Using service As New ServiceStandIn(ServicePort + 1)
             File.WriteAllText(Path.Combine(service.Updates, "a.txt"), "new")
-            WritePack({{"a.txt", service.Url("updates/a.txt")}, {"gone.txt", service.Url("updates/gone.txt")}})
+            WritePack({{"a.txt", service.Url("updates/a.txt"), Files.GenerateCRC(Path.Combine(service.Updates, "a.txt"))},
+                       {"gone.txt", service.Url("updates/gone.txt"), ""}})
 
             Dim output As String = RunUpdater()
 
@@ -68,9 +71,43 @@ Public Class UpdaterProgramTests
     End Sub
 
     <Fact>
+    Public Sub AFileThatDiffersFromItsChecksumIsNotInstalled()
+        Using service As New ServiceStandIn(ServicePort + 1)
+            Dim served As String = Path.Combine(service.Updates, "a.txt")
+            File.WriteAllText(served, "new")
+            WritePack({{"a.txt", service.Url("updates/a.txt"), Files.GenerateCRC(served)}})
+            File.WriteAllText(served, "changed")
+
+            RunUpdater()
+        End Using
+        Assert.Contains("Download a.txt ERROR", ReadLog(updater))
+        Assert.Equal("old", File.ReadAllText(Path.Combine(host, "a.txt")))
+    End Sub
+
+    <Fact>
+    Public Sub ARollbackGoesOnPastAFileItCannotRestore()
+        Dim upd As New UpdatingProvider
+        Dim flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
+        Dim folder As String = CStr(GetType(UpdatingProvider).GetField("IAPRollbackFolder", flags).GetValue(upd))
+        Dim list = CType(GetType(UpdatingProvider).GetField("RollbackList", flags).GetValue(upd), Dictionary(Of String, RollbackFileInfo))
+        Directory.CreateDirectory(folder)
+        Dim locked As String = Path.Combine(host, "locked.txt")
+        File.WriteAllText(locked, "old")
+        For Each f As String In {locked, Path.Combine(host, "a.txt")}
+            list.Add(f, New RollbackFileInfo(f, folder))
+            File.WriteAllText(f, "new")
+        Next
+
+        Using File.Open(locked, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+            Assert.False(CBool(GetType(UpdatingProvider).GetMethod("ExecuteRollback", flags).Invoke(upd, Nothing)))
+        End Using
+        Assert.Equal("old", File.ReadAllText(Path.Combine(host, "a.txt")))
+    End Sub
+
+    <Fact>
     Public Sub APathOutsideTheHostFolderIsRefused()
         Dim outside As String = "outside-" & Guid.NewGuid().ToString("N") & ".txt"
-        WritePack({{"..\" & outside, New Uri(Path.Combine(host, "a.txt")).AbsoluteUri}})
+        WritePack({{"..\" & outside, New Uri(Path.Combine(host, "a.txt")).AbsoluteUri, ""}})
 
         RunUpdater()
 
