@@ -61,6 +61,8 @@ Public Class Processes
 		Try
 			p = Process.Start(pstart)
 		Catch ex As Exception
+			IAPManager.WriteLog("Error starting '" & filename & "': " & ex.Message)
+			MessageBox.Show(IAPMessagesManager.GetMessage("E001") & vbNewLine & vbNewLine & ex.Message, filename, MessageBoxButtons.OK, MessageBoxIcon.Error)
 		Finally
 			If Not p Is Nothing Then p.Dispose()
 		End Try
