@@ -549,7 +549,12 @@ Namespace UpdatingObjects
             If IO.File.Exists(destFile) Then
                 'Have a file with the same name. check the cs to determine the need to download
 
-                downlFile = Not Utils.Files.GenerateCRC(destFile) = f.CHECKSUM
+                Try
+                    downlFile = Not Utils.Files.GenerateCRC(destFile) = f.CHECKSUM
+                Catch ex As Exception
+                    IAPManager.WriteLog("Error processing file " & f.LOCALPATH & " -> " & ex.Message)
+                    Return False
+                End Try
 
             End If
 
