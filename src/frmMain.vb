@@ -278,6 +278,7 @@ Friend Class frmMain
     End Sub
     Private Sub bwUpgrade_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles bwUpgrade.RunWorkerCompleted
         IAPManager.WriteLog("end updating")
+        If e.Error IsNot Nothing Then IAPManager.WriteLog("update error: " & e.Error.Message)
         Try
             ' The first command-line argument is the program to restart. With no arguments, the
             ' index throws, and the catch below logs it.
@@ -297,7 +298,7 @@ Friend Class frmMain
                 System.Threading.Thread.Sleep(2000)
             End If
         Catch ex As Exception
-            IAPManager.WriteLog("when restarting application, no arguments were found")
+            IAPManager.WriteLog("when restarting application: " & ex.Message)
         End Try
 
 
