@@ -14,6 +14,8 @@ Friend Class WMI
 		For Each item In moc
 			mos.Add(item)
 		Next
+		moc.Dispose()
+		mosearcher.Dispose()
 		Return mos
 	End Function
 
