@@ -35,8 +35,8 @@ Friend Class ProxyProvider
 
     Public Shared Function NeedProxy(ByRef ws As Global.Alberix.IAP.Alberix.IAP.IAPService) As Boolean
         Dim settings = WebRequest.DefaultWebProxy
-        Dim isAdmin = settings.IsBypassed(New Uri(ws.Url))
-        Return Not isAdmin
+        Dim isBypassed = settings.IsBypassed(New Uri(ws.Url))
+        Return Not isBypassed
     End Function
 
 	Public Shared Function LoadConfigs() As ProxyProvider

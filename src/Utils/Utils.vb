@@ -23,9 +23,9 @@ Namespace Utils
 
         Friend Shared Function GenerateCRC(filename As String) As String
 
-            Dim hmachash() As Byte = {&H0, &H0, &H0, &H0}
+            Dim hmacKey() As Byte = {&H0, &H0, &H0, &H0}
             Dim fs As IO.Stream = New IO.FileStream(filename, IO.FileMode.Open, IO.FileAccess.Read)
-            Dim cg As New HMACSHA1(hmachash, True)
+            Dim cg As New HMACSHA1(hmacKey, True)
             Dim bHash() As Byte = cg.ComputeHash(fs)
             fs.Close()
             Return Convert.ToBase64String(bHash)
