@@ -117,8 +117,7 @@ Namespace UpdatingObjects
         End Function
 
         Private Function PackageBody() As String
-            Dim strxml As String = ds.GetXml
-            Return Utils.SecurityProvider.Encrypt(strxml)
+            Return Utils.SecurityProvider.Encrypt(ds.GetXml)
         End Function
 
         Public Function SavePackage(filename As String) As Boolean
@@ -270,7 +269,7 @@ Namespace UpdatingObjects
             Return uPack.SavePackage(Me.IAPFile)
         End Function
 
-        Private Function GetUpdateList(ByRef lic As LicensingObjects.LicenseInfo)
+        Private Function GetUpdateList(ByRef lic As LicensingObjects.LicenseInfo) As UpdatePackage
 
             Dim uPack As New UpdatePackage
 

@@ -73,7 +73,6 @@ Friend Class ProxyProvider
 
 	Public Shared Function SaveConfigs(ByVal address As String, ByVal port As Integer, Optional ByVal user As String = "", Optional ByVal pass As String = "") As Boolean
 		Dim returnCode = False
-		Dim fi As New FileInfo(filename)
 		Using sw As StreamWriter = File.CreateText(filename)
 			Using xw As XmlTextWriter = New XmlTextWriter(sw)
 				Try
@@ -91,7 +90,6 @@ Friend Class ProxyProvider
 				End Try
 			End Using
 		End Using
-		fi = Nothing
 		Return returnCode
 	End Function
 
