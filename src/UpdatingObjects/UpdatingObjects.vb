@@ -348,31 +348,28 @@ Namespace UpdatingObjects
             applicationFolder = applicationFolder.Replace(_tempFolder, "")
             lockFile = applicationFolder & "IAP.upd"              'Simple file to mark if the application is already in use.
 
-            '3. Start doing the update.
-            '   3.a.    Create LOCK file with any content
+            'Start doing the update: create LOCK file with any content
             IAPManager.WriteLog("Creating lock...")
             Lock_Create()
 
-            '   3.b.    Creating Rollback process
+            'Creating Rollback process
             IAPManager.WriteLog("Setting up rollback folder...")
             If Me.SetupRollback() Then
 
                 IAPManager.WriteLog("Rollback folder OK.")
 
-                '   3.c.    loading update pack
+                'loading update pack
                 Dim pack As New UpdatePackage
                 IAPManager.WriteLog("Loading pack...")
                 If pack.LoadPackage(Me.IAPFile) Then
 
                     IAPManager.WriteLog("Pack loaded. Processing pack...")
-                    '   3.d.    Pack loaded.. do the stuff!
-                    '           3.d.a   Keep backup of files to update.
-                    '           3.d.b   Effective file change
+                    'Pack loaded: keep a backup of each file to update, then change the file
                     If ProcessPack(pack) Then
                         IAPManager.WriteLog("Update complete!")
                         RaiseEvent UpdateStatus(100, 100, IAPMessagesManager.GetMessage("U002"))
                     Else
-                        '   4.      Rolling back on error
+                        'Rolling back on error
                         If ExecuteRollback() Then
                             IAPManager.WriteLog("Rollback complete.")
                             RaiseEvent UpdateStatus(0, 100, IAPMessagesManager.GetMessage("U003"))
@@ -399,7 +396,7 @@ Namespace UpdatingObjects
                 Threading.Thread.Sleep(5000)
             End If
 
-            '   Last step: Clean workspace 
+            'Clean workspace
             IAPManager.WriteLog("Cleaning workspace...")
             CleanWorkspace()
             IAPManager.WriteLog("Workspace deleted.")
