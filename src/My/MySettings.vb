@@ -72,8 +72,8 @@ Namespace My
          Global.System.Configuration.DefaultSettingValueAttribute("http://licensing.example/IAPService.asmx")>  _
         Public ReadOnly Property IAP_REPOSITORY() As String
             Get
-                ' This is also application-scoped and read-only at run time. Nothing in the
-                ' service client reads it; the client takes its endpoint from the setting above.
+                ' This is also application-scoped and read-only at run time. IAPService.UrlUpdate
+                ' reads it and points every service call at it, in place of the setting above.
                 Return CType(Me("IAP_REPOSITORY"),String)
             End Get
         End Property
